@@ -1,0 +1,131 @@
+using System;
+using System.Collections;
+using System.Web;
+using System.IO;
+using System.Web.Caching;
+
+
+namespace SytaZo.Net
+{
+	public class AppHelper
+	{
+		/// <summary>
+		/// Returns key itself when the chosen language has no entry; matching ignores case.
+		/// </summary>
+		public static string GetString(string key)
+		{
+			HttpContext ctx = HttpContext.Current;    
+			string str = "";
+			string strErrorS = "0";
+			try
+			{
+				Hashtable l = GetSupportslans(ctx);
+				string lan = "";
+                
+				
+				strErrorS +="1";
+				HttpCookie lc = ctx.Request.Cookies["DefaultLanguage"];				
+				if(lc!=null) 
+				{
+					lan = lc.Value.ToLower();
+					strErrorS +="2";
+				}
+				else
+				{
+					strErrorS +="3";
+					// The first browser language that matches a loaded file wins, else en-us; the
+					// cookie keeps that choice afterwards.
+					string[] ss = ctx.Request.UserLanguages;
+					
+					strErrorS +="4";
+					if(ss!=null)
+					{
+						foreach(string s in ss)
+						{
+							if(l.ContainsKey(s.ToLower()))
+							{
+								lan = s.ToLower();
+								break;
+							}
+						}
+					}
+					strErrorS +="5";
+					if(lan=="") lan="en-us";
+					strErrorS +="6";
+					lc = new HttpCookie("DefaultLanguage",lan);
+					ctx.Response.Cookies.Add(lc);
+					strErrorS +="7";
+				}
+				strErrorS +="8";
+				Hashtable t = (Hashtable)l[lan];
+				strErrorS +="9";
+				strErrorS+="[lan="+lan+"]";
+				strErrorS+="[key.ToLower()="+key.ToLower()+"]";
+				if( t.ContainsKey(key.ToLower()))
+				{
+					strErrorS +="a";
+					str = (string) t[key.ToLower()];
+				}
+				else
+				{
+					strErrorS +="b";
+					str = string.Format("{0}",key);
+				} 
+				strErrorS +="c";
+			}
+			catch(Exception e)
+			{
+				strErrorS +="d";
+				throw e;
+			}
+			return str;
+		}
+
+		private static Hashtable GetSupportslans(HttpContext con)
+		{
+			// Keys are file names before the first dot, so en-us.txt gives en-us. The table is
+			// dropped after five idle minutes or when the folder changes.
+			Hashtable l = (Hashtable)HttpRuntime.Cache["Supportslans"];
+			if(l == null)
+			{
+				l = new Hashtable();
+				DirectoryInfo d = new DirectoryInfo(con.Server.MapPath("Language"));
+				foreach(FileInfo f in d.GetFiles())
+				{
+					l.Add(f.Name.Remove(f.Name.IndexOf(".")),GetLanguage(f));
+				}
+				CacheDependency cd = new CacheDependency(d.FullName);
+				HttpRuntime.Cache.Add("Supportslans",l,cd,
+					System.Web.Caching.Cache.NoAbsoluteExpiration,new TimeSpan(0,5,0),
+					CacheItemPriority.Normal,null);
+			}
+			return l;
+		}
+
+		/// <summary>
+		/// Splits each line at its first '=' after removing tabs; keys are lowercased, a duplicate
+		/// key throws, and lines starting with '=' are skipped.
+		/// </summary>
+		private static Hashtable GetLanguage(FileInfo f)
+		{
+			Hashtable t = new Hashtable();
+			StreamReader sr = new StreamReader(f.OpenRead());
+			string strline = sr.ReadLine();
+			while(strline!=null)
+			{
+				if(strline!=null&(strline.IndexOf("=")>0))
+				{
+					strline = strline.Replace("\t","");
+					string[] strs = new string[2];
+					strs[0] = strline.Remove(strline.IndexOf("="));
+					strs[1] = strline.Substring(strline.IndexOf("=")+1);
+					t.Add(strs[0].ToLower().Trim(),strs[1].Trim());
+				}
+				strline = sr.ReadLine();
+			}
+			sr.Close();
+			return t;
+		}
+	}
+
+}
