@@ -1,0 +1,1 @@
+<%@ Application Language="C#" Inherits="WebFtp.Global_asax" %>
