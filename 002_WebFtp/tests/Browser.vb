@@ -106,6 +106,13 @@ Public Class Browser
         Return WebUtility.HtmlDecode(Regex.Match(tag, "\s" & name & "=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value)
     End Function
 
+    ''' <summary>Signs in on a page that holds ucLogin as UcLogin1, then loads the page again.</summary>
+    Public Function SignIn(ByVal path As String, Optional ByVal password As String = "") As String
+        [Get](path)
+        Post("UcLogin1$btnLogin", New Dictionary(Of String, String) From {{"UcLogin1$txtUsername", "admin"}, {"UcLogin1$txtPassword", password}})
+        Return [Get](path)
+    End Function
+
     ''' <summary>The text of the element with this id, tags removed.</summary>
     Public Function Text(ByVal id As String) As String
         Dim m = Regex.Match(Html, "<(\w+)[^>]*\sid=""" & id & """[^>]*>(.*?)</\1>", RegexOptions.Singleline)
