@@ -32,6 +32,9 @@ http {
 CONF
 fastcgi-mono-server4 /applications=/:"$site" /socket=tcp:127.0.0.1:$fcgi > "$run/fastcgi.log" 2>&1 &
 pids="$!"
+# The licence-service stand-in listens where the site's web.config points the service.
+python3 "$(dirname "$0")/stubs/licence.py" "$site/web.config" > "$run/licence.log" 2>&1 &
+pids="$pids $!"
 nginx -p "$run" -c "$run/nginx.conf" < /dev/null > /dev/null 2>&1 &
 pids="$pids $!"
 trap "kill $pids 2>/dev/null; wait" EXIT

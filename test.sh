@@ -10,6 +10,7 @@ dotnet build -nologo -v q 002_WebFtp/tests/WebFtp.Tests.vbproj
 run=$root/.run/test; rm -rf "$run"; mkdir -p "$run"
 site=$run/site; tests=002_WebFtp/tests/bin/Debug/net48
 cp -r 002_WebFtp/src "$site"; rm -rf "$site/obj" "$site/App_Data"; mkdir -p "$site/App_Data/Logs"
+sed -i "s|http://127.0.0.1:[0-9]*/|http://127.0.0.1:$((port + 2000))/|" "$site/web.config"
 pids=()
 trap 'kill "${pids[@]}" 2>/dev/null; wait 2>/dev/null' EXIT
 ./serve.sh "$site" $port "$run/serve" & pids+=($!)

@@ -41,7 +41,7 @@ Namespace valnetec
             MyBase.New
             ' Set through the shadowed Url property so the setter's credential check runs from the
             ' start.
-            Me.Url = "http://pos.ec/services/FtpPortal.asmx"
+            Me.Url = My.Settings.WebFtp_valnetec1_FtpPortal
             ' A localhost URL with a port of 1024 or above starts with the process's Windows
             ' credentials. The flag stays False so a later move to a remote URL can turn them off
             ' again.
