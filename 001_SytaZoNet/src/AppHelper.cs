@@ -54,6 +54,7 @@ namespace SytaZo.Net
 					strErrorS +="6";
 					lc = new HttpCookie("DefaultLanguage",lan);
 					ctx.Response.Cookies.Add(lc);
+					ctx.Request.Cookies.Add(lc);
 					strErrorS +="7";
 				}
 				strErrorS +="8";

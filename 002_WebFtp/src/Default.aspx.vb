@@ -58,7 +58,7 @@ Partial Public Class _Default
                 ddlServer.Visible = False
                 txtServer.Visible = False
                 Literal1.Visible = False
-                txtServer.Text = CType(sites(0), site).url
+                txtServer.Text = CType(sites(0), site).urlwithport
             Else
                 txtServer.Visible = False
                 ddlServer.DataTextField = "name"
@@ -190,6 +190,7 @@ Partial Public Class _Default
 
     Private Sub Page_PreRender(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
         Me.IpInfo.Text = String.Format("<dt>{1}：<dd> {0}", Request.UserHostAddress, AppHelper.GetString("YouComeFrom"))
+        Me.IpInfo.Visible = Config.GetValue("ShowIpAddr")
 
         Me.Literal1.Text = AppHelper.GetString("ServerLocate")
         Me.cmdLogin.Text = AppHelper.GetString("Login")
