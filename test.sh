@@ -10,11 +10,14 @@ dotnet build -nologo -v q 002_WebFtp/tests/WebFtp.Tests.vbproj
 run=$root/.run/test; rm -rf "$run"; mkdir -p "$run"
 site=$run/site; tests=002_WebFtp/tests/bin/Debug/net48
 cp -r 002_WebFtp/src "$site"; rm -rf "$site/obj" "$site/App_Data"; mkdir -p "$site/App_Data/Logs"
+cp 002_WebFtp/tests/site/*.aspx "$site"; cp $tests/WebFtp.Tests.dll "$site/bin"
 pids=()
 trap 'kill "${pids[@]}" 2>/dev/null; wait 2>/dev/null' EXIT
 ./serve.sh "$site" $port "$run/serve" & pids+=($!)
+mkdir "$run/ftp"; /usr/bin/python3 -m pyftpdlib -i 127.0.0.1 -p $((port + 2100)) -d "$run/ftp" -u webftp -P webftp > "$run/ftp.log" 2>&1 & pids+=($!)
 for i in $(seq 60); do curl -s -o /dev/null "http://127.0.0.1:$port/" && break; sleep 1; done
 export WEBFTP_URL=http://127.0.0.1:$port/ WEBFTP_SITE=$site
+export WEBFTP_FTP=$run/ftp WEBFTP_FTP_PORT=$((port + 2100))
 xunit=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 status=0
 mono "$xunit" 001_SytaZoNet/tests/bin/Debug/net48/SytaZo.Net.Tests.dll $tests/WebFtp.Tests.dll \

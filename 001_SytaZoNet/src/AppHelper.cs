@@ -42,9 +42,9 @@ namespace SytaZo.Net
 					{
 						foreach(string s in ss)
 						{
-							if(l.ContainsKey(s.ToLower()))
+							if(l.ContainsKey(s.Split(';')[0].ToLower()))
 							{
-								lan = s.ToLower();
+								lan = s.Split(';')[0].ToLower();
 								break;
 							}
 						}
