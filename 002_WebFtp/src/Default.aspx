@@ -2,7 +2,7 @@
 <%@ Register TagPrefix="uc" TagName="ucCopyright" Src="ucCopyright.ascx" %>
 <!DOCTYPE html>
 <html>
-<head><title>FTP Portal</title></head>
+<head><meta charset="utf-8" /><title>FTP Portal</title></head>
 <body>
     <form id="Login" runat="server">
         <div>

@@ -1,7 +1,7 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="WebFtp.listview" %>
 <!DOCTYPE html>
 <html>
-<head><title>FTP Portal</title></head>
+<head><meta charset="utf-8" /><title>FTP Portal</title></head>
 <body>
     <form id="form1" runat="server">
         <asp:GridView ID="gvFiles" runat="server" AutoGenerateColumns="false">
