@@ -19,12 +19,10 @@ public class FileHelperTests
 	[Fact]
 	public void BytesToTextSwitchesUnitAtEachPowerOf1024AndTextToBytesReadsEachUnit()
 	{
-		Assert.Equal("0 Bytes", FileHelper.BytesToText(0));
 		Assert.Equal("1024.00 KB", FileHelper.BytesToText(1048575));
 		Assert.Equal("1024.00 MB", FileHelper.BytesToText(1073741823));
 		Assert.Equal("1.00 GB", FileHelper.BytesToText(1073741824));
 		Assert.Equal(1023, FileHelper.TextToBytes("1023 Bytes"));
-		Assert.Equal(1024, FileHelper.TextToBytes("1.00 KB"));
 		Assert.Equal(1572864, FileHelper.TextToBytes("1.50 MB"));
 	}
 

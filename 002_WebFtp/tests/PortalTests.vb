@@ -2,10 +2,7 @@ Imports System.IO
 Imports System.Net.Sockets
 Imports Mono.Data.Sqlite
 
-''' <summary>
-''' The portal login page, the file list and the error page, behind the licence check: a test sets
-''' the edition through the test copy's Edition.aspx, and Dispose removes it again.
-''' </summary>
+' The portal pages behind the licence check: a test sets the edition, Dispose removes it.
 Public Class PortalTests
     Implements IDisposable
 
