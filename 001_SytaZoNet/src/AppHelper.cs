@@ -42,9 +42,9 @@ namespace SytaZo.Net
 					{
 						foreach(string s in ss)
 						{
-							if(l.ContainsKey(s.ToLower()))
+							if(l.ContainsKey(s.Split(';')[0].ToLower()))
 							{
-								lan = s.ToLower();
+								lan = s.Split(';')[0].ToLower();
 								break;
 							}
 						}
@@ -54,6 +54,7 @@ namespace SytaZo.Net
 					strErrorS +="6";
 					lc = new HttpCookie("DefaultLanguage",lan);
 					ctx.Response.Cookies.Add(lc);
+					ctx.Request.Cookies.Add(lc);
 					strErrorS +="7";
 				}
 				strErrorS +="8";
