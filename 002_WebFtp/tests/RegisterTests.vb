@@ -63,6 +63,8 @@ Public Class RegisterTests
         free.Post("btnFstReg")
         Assert.Contains("序號 00000-00000-00000-00000-00000 註冊失敗", free.Html)
         Assert.Equal(0, New SiteData().ExecuteGetTable("Select * from RegData").Rows.Count)
+        free.Get("Default.aspx")
+        Assert.EndsWith("/register.aspx", free.Url.AbsolutePath)
     End Sub
 
     <Fact>
