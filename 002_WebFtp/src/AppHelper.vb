@@ -228,10 +228,10 @@ Public Class AppHelper
 
   
     ''' <summary>
-    ''' Cache entries using this dependency drop whenever App_Data\Info.db changes.
+    ''' Cache entries using this dependency drop whenever App_Data\Info.dat changes.
     ''' </summary>
     Public Shared Function CD() As Caching.CacheDependency
-        Return New Caching.CacheDependency(BuildPath(HttpRuntime.AppDomainAppPath) & "App_Data\Info.db")
+        Return New Caching.CacheDependency(BuildPath(HttpRuntime.AppDomainAppPath) & "App_Data\Info.dat")
     End Function
 
     Public Shared Function BuildPath(ByVal spath As String) As String
