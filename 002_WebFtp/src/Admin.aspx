@@ -7,7 +7,7 @@
 <%@ Register TagPrefix="uc" TagName="ucCopyright" Src="ucCopyright.ascx" %>
 <!DOCTYPE html>
 <html>
-<head><title>管理</title></head>
+<head><meta charset="utf-8" /><title>管理</title></head>
 <body>
     <form id="form1" runat="server">
         <asp:Panel ID="Panel1" runat="server">
