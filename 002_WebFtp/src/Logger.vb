@@ -11,7 +11,7 @@ Public Class LogDbDropdownlist
         Dim sLogsDB, sFileName, sShortName As String
         sLogsDB = HttpContext.Current.Server.MapPath(".") & "\App_Data\Logs"
         For Each sFileName In Directory.GetFiles(sLogsDB, "*.log")
-            sShortName = sFileName.Substring(sFileName.LastIndexOf("\") + 1)
+            sShortName = Path.GetFileName(sFileName)
             Items.Add(New ListItem(sShortName, sFileName))
         Next
     End Sub

@@ -154,6 +154,6 @@ System.Configuration.DefaultSettingValueAttribute("True")> _
 
     Private Function ParentBuildCallbackArgument(ByVal pageIndex As Integer) As String
         Dim theMethodInfo2 As System.Reflection.MethodInfo = GetType(GridView).GetMethod("BuildCallbackArgument", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, New Type() {GetType(Integer)}, Nothing)
-        Return DirectCast(theMethodInfo2.Invoke(Me, New Object() {pageIndex}), String)
+        Return DirectCast(theMethodInfo2?.Invoke(Me, New Object() {pageIndex}), String)
     End Function
 End Class

@@ -129,14 +129,14 @@ Public Class ucLogViewer
 
             vArgs = New Object() {String.Format(strFormat, strFile), _
                           String.Format(strFormat, tmpDataFile)}
-            oJRO = Activator.CreateInstance(Type.GetTypeFromProgID("JRO.JetEngine"))
+            oJRO = CreateObject("JRO.JetEngine")
             oJRO.GetType.InvokeMember("CompactDatabase", System.Reflection.BindingFlags.InvokeMethod, Nothing, oJRO, vArgs)
 
             ' The original is deleted first because File.Move does not overwrite an existing file.
             File.Delete(strFile)
             File.Move(tmpDataFile, strFile)
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oJRO)
+            If System.Runtime.InteropServices.Marshal.IsComObject(oJRO) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oJRO)
             oJRO = Nothing
             Compact_MDB = True
         Catch ex As Exception
