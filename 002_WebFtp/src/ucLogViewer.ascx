@@ -8,7 +8,7 @@
 <input type="hidden" id="IpAddress" name="IpAddress" />
 <input type="hidden" id="CreateDate" name="CreateDate" />
 <table>
-    <tr><td>Log 檔</td><td><wf:LogDbDropdownlist ID="LogDbDropdownlist1" runat="server" AutoPostBack="true" /></td></tr>
+    <tr><td>Log 檔</td><td><wf:LogDbDropdownlist ID="LogDbDropdownlist1" runat="server" AutoPostBack="true" EnableViewState="false" /></td></tr>
     <tr><td>檔案大小</td><td><asp:Literal ID="litSize" runat="server" /></td></tr>
     <tr><td></td><td><asp:Literal ID="litLogRange" runat="server" /> <asp:Literal ID="litRowCount" runat="server" /></td></tr>
     <tr><td>每頁筆數</td><td>

@@ -126,6 +126,8 @@ Public Class LogViewerTests
 
         View.Post("UcLogViewer1$btnSaveDB")
         Assert.Contains("沒有 Log 檔可以封存 !", View.Html)
+        Assert.Contains(">" & archive & "</option>", View.Html)
+        Assert.DoesNotContain(">System.log</option>", View.Html)
 
         Login("a.example:21", "next", "10.0.0.1")
         Open(archive)
