@@ -19,6 +19,7 @@ http {
     server {
         listen 127.0.0.1:$port;
         root $site;
+        charset utf-8;
         location / {
             index Default.aspx;
             fastcgi_index Default.aspx;
