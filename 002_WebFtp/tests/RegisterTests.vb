@@ -88,7 +88,7 @@ Public Class RegisterTests
         data.ExecuteNonQuery("Insert into RegData(SerialNo,Hash1,Hash2) values(@sn,'',@Hash2)", params, 1, Nothing)
         Try
             File.Delete(stamp)
-            File.SetLastWriteTime(Path.Combine(Browser.SiteDir, "web.config"), Now)
+            Call New Browser().Get("Restart.aspx")
             For i = 1 To 60
                 Call New Browser().Get("Error.aspx")
                 If File.Exists(stamp) Then Exit For
