@@ -5,25 +5,18 @@ using Xunit;
 public class FileHelperTests
 {
 	[Fact]
-	public void BytesToTextAndBackUseBinaryUnits()
+	public void BytesToTextSwitchesUnitAtEachPowerOf1024AndTextToBytesReadsEachUnit()
 	{
 		Assert.Equal("1023 Bytes", FileHelper.BytesToText(1023));
 		Assert.Equal("1.00 KB", FileHelper.BytesToText(1024));
-		Assert.Equal("1.50 KB", FileHelper.BytesToText(1536));
-		Assert.Equal("1.00 MB", FileHelper.BytesToText(1048576));
-		Assert.Equal("2.00 GB", FileHelper.BytesToText(2147483648));
-		Assert.Equal(1536, FileHelper.TextToBytes("1.50 KB"));
-		Assert.Equal(2147483648, FileHelper.TextToBytes("2.00 GB"));
-	}
-
-	[Fact]
-	public void BytesToTextSwitchesUnitAtEachPowerOf1024AndTextToBytesReadsEachUnit()
-	{
 		Assert.Equal("1024.00 KB", FileHelper.BytesToText(1048575));
+		Assert.Equal("1.00 MB", FileHelper.BytesToText(1048576));
 		Assert.Equal("1024.00 MB", FileHelper.BytesToText(1073741823));
 		Assert.Equal("1.00 GB", FileHelper.BytesToText(1073741824));
 		Assert.Equal(1023, FileHelper.TextToBytes("1023 Bytes"));
+		Assert.Equal(1536, FileHelper.TextToBytes("1.50 KB"));
 		Assert.Equal(1572864, FileHelper.TextToBytes("1.50 MB"));
+		Assert.Equal(2147483648, FileHelper.TextToBytes("2.00 GB"));
 	}
 
 	[Fact]
