@@ -25,24 +25,11 @@ Public Class AdminTests
         Return b
     End Function
 
-    Private Shared Function Form(ByVal ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
-
-    ''' <summary>In-process calls read the served site's App_Data, as the site's own code does.</summary>
-    Private Shared Sub UseSite()
-        AppDomain.CurrentDomain.SetData(".appPath", Browser.SiteDir & "/")
-    End Sub
-
     <Fact>
     Public Sub SignInRefusesAWrongUserAndTheMenuOpensEachView()
         Dim b As New Browser()
         b.Get("Admin.aspx")
-        b.Post("UcLogin1$btnLogin", Form("UcLogin1$txtUsername", "guest", "UcLogin1$txtPassword", ""))
+        b.Post("UcLogin1$btnLogin", Browser.Form("UcLogin1$txtUsername", "guest", "UcLogin1$txtPassword", ""))
         Assert.Equal(Refused, Message(b))
         Assert.False(SignedIn(b))
         b.SignIn("Admin.aspx")
@@ -56,17 +43,17 @@ Public Class AdminTests
     <Fact>
     Public Sub SettingsAreSavedAndShownAgainAndNonNumbersAreRefused()
         Dim b = Admin()
-        Dim changes = Form("UcConfig1$ddlShowIpAddr", "False", "UcConfig1$txtM_Port", "2121", "UcConfig1$ddlM_PASV", "False",
+        Dim changes = Browser.Form("UcConfig1$ddlShowIpAddr", "False", "UcConfig1$txtM_Port", "2121", "UcConfig1$ddlM_PASV", "False",
                            "UcConfig1$ddlM_MsgLevel", "1", "UcConfig1$txtMaxSize", "8192", "UcConfig1$txtAllowEdit", "txt,log",
                            "UcConfig1$txtUsername", "boss")
         Dim old = changes.ToDictionary(Function(p) p.Key, Function(p) b.Fields(p.Key))
         Try
-            b.Post("UcConfig1$btnSave", Form("UcConfig1$txtM_Port", "p21"))
+            b.Post("UcConfig1$btnSave", Browser.Form("UcConfig1$txtM_Port", "p21"))
             Assert.Equal(NotAPort, Message(b))
-            b.Post("UcConfig1$btnSave", Form("UcConfig1$txtMaxSize", "4MB"))
+            b.Post("UcConfig1$btnSave", Browser.Form("UcConfig1$txtMaxSize", "4MB"))
             Assert.Equal("值需為 1~102400 範圍間的整數值", Message(b))
             b.Post("UcConfig1$btnSave", changes)
-            b.PostBack("UcConfig1$rbAllowAny", Form("UcConfig1$rbAllowAny", "False"))
+            b.PostBack("UcConfig1$rbAllowAny", Browser.Form("UcConfig1$rbAllowAny", "False"))
             b.Get("Admin.aspx")
             For Each pair In changes
                 Assert.Equal(pair.Value, b.Fields(pair.Key))
@@ -76,7 +63,7 @@ Public Class AdminTests
         Finally
             b.Get("Admin.aspx")
             b.Post("UcConfig1$btnSave", old)
-            b.PostBack("UcConfig1$rbAllowAny", Form("UcConfig1$rbAllowAny", "True"))
+            b.PostBack("UcConfig1$rbAllowAny", Browser.Form("UcConfig1$rbAllowAny", "True"))
         End Try
     End Sub
 
@@ -84,19 +71,19 @@ Public Class AdminTests
     Public Sub ANewPasswordIsStoredHashedAndThenNeededToSignIn()
         Dim b = Admin()
         Try
-            b.Post("UcConfig1$btnSave", Form("UcConfig1$txtPassword", "s3cret"))
+            b.Post("UcConfig1$btnSave", Browser.Form("UcConfig1$txtPassword", "s3cret"))
             Assert.Matches("^[0-9A-F]{40}$", b.Fields("UcConfig1$txtPassword"))
             Dim other As New Browser()
             other.Get("Admin.aspx")
-            other.Post("UcLogin1$btnLogin", Form("UcLogin1$txtUsername", "admin", "UcLogin1$txtPassword", ""))
+            other.Post("UcLogin1$btnLogin", Browser.Form("UcLogin1$txtUsername", "admin", "UcLogin1$txtPassword", ""))
             Assert.Equal(Refused, Message(other))
             other.SignIn("Admin.aspx", "s3cret")
             Assert.True(SignedIn(other))
         Finally
             ' The page stores the hash of an empty password; the row goes, to leave no password.
             b.Get("Admin.aspx")
-            b.Post("UcConfig1$btnSave", Form("UcConfig1$txtPassword", ""))
-            UseSite()
+            b.Post("UcConfig1$btnSave", Browser.Form("UcConfig1$txtPassword", ""))
+            Browser.UseSite()
             Config.Delete("Password")
         End Try
         Assert.True(SignedIn(Admin()))
@@ -113,28 +100,28 @@ Public Class AdminTests
     <Fact>
     Public Sub ASiteIsAddedUpdatedAndDeleted()
         Dim b = Admin(), prefix = ""
-        b.Post("UcConfig1$btnAdd", Form("UcConfig1$txSiteUrl", "ftp.example", "UcConfig1$txSitePort", "p21"))
+        b.Post("UcConfig1$btnAdd", Browser.Form("UcConfig1$txSiteUrl", "ftp.example", "UcConfig1$txSitePort", "p21"))
         Assert.Equal(NotAPort, Message(b))
-        b.Post("UcConfig1$btnAdd", Form("UcConfig1$txSiteUrl", "", "UcConfig1$txSitePort", "21"))
+        b.Post("UcConfig1$btnAdd", Browser.Form("UcConfig1$txSiteUrl", "", "UcConfig1$txSitePort", "21"))
         Assert.Equal("請設定站台位址", Message(b))
-        b.Post("UcConfig1$btnAdd", Form("UcConfig1$txSiteName", "Admin test", "UcConfig1$txSiteUrl", "ftp.example", "UcConfig1$txSitePort", "2121"))
+        b.Post("UcConfig1$btnAdd", Browser.Form("UcConfig1$txSiteName", "Admin test", "UcConfig1$txSiteUrl", "ftp.example", "UcConfig1$txSitePort", "2121"))
         Assert.Equal("新增成功!!", Message(b))
         Try
             Dim row = SiteRow(b, "Admin test", prefix)
             Assert.Equal("ftp.example", b.Fields(prefix & "txEditSiteUrl"))
-            b.PostBack("UcConfig1$GridView1", Form("__EVENTARGUMENT", "Select$" & row, prefix & "txEditSiteUrl", "ftp2.example", prefix & "txEditSitePort", "2200"))
+            b.PostBack("UcConfig1$GridView1", Browser.Form("__EVENTARGUMENT", "Select$" & row, prefix & "txEditSiteUrl", "ftp2.example", prefix & "txEditSitePort", "2200"))
             Assert.Equal("更新成功!!", Message(b))
             b.Get("Admin.aspx")
             row = SiteRow(b, "Admin test", prefix)
             Assert.Equal("ftp2.example", b.Fields(prefix & "txEditSiteUrl"))
             Assert.Equal("2200", b.Fields(prefix & "txEditSitePort"))
-            b.PostBack("UcConfig1$GridView1", Form("__EVENTARGUMENT", "Delete$" & row))
+            b.PostBack("UcConfig1$GridView1", Browser.Form("__EVENTARGUMENT", "Delete$" & row))
             Assert.Equal("刪除成功!!", Message(b))
             Assert.Equal(-1, SiteRow(b, "Admin test", prefix))
         Finally
             b.Get("Admin.aspx")
             Dim row = SiteRow(b, "Admin test", prefix)
-            If row >= 0 Then b.PostBack("UcConfig1$GridView1", Form("__EVENTARGUMENT", "Delete$" & row))
+            If row >= 0 Then b.PostBack("UcConfig1$GridView1", Browser.Form("__EVENTARGUMENT", "Delete$" & row))
         End Try
     End Sub
 
@@ -143,9 +130,9 @@ Public Class AdminTests
         Dim uc = "Uc" & kind & "1$", tw = uc & "tw" & kind, en = uc & "en" & kind
         Dim b = Admin()
         b.PostBack(button)
-        Dim old = Form(tw, b.Fields(tw), en, b.Fields(en))
+        Dim old = Browser.Form(tw, b.Fields(tw), en, b.Fields(en))
         Try
-            b.Post(uc & "btnSave", Form(tw, "測試" & kind, en, "Test " & kind))
+            b.Post(uc & "btnSave", Browser.Form(tw, "測試" & kind, en, "Test " & kind))
             Assert.Equal("修改成功!!", Message(b))
             Dim data = Path.Combine(Browser.SiteDir, "App_Data")
             Assert.Equal("測試" & kind, File.ReadAllText(Path.Combine(data, "tw." & kind & ".txt")))
@@ -171,7 +158,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub ConfigGivesItsDefaultsUntilAValueIsSavedAndOnceItIsDeleted()
-        UseSite()
+        Browser.UseSite()
         Try
             Config.Delete("m_Port")
             Assert.Equal("21", Config.GetValue("m_Port"))
@@ -191,7 +178,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub OnlyAWholeEntryOfAllowEditMakesAFileEditable()
-        UseSite()
+        Browser.UseSite()
         Assert.Equal("txt,htm,html", Config.GetValue("AllowEdit"))
         Assert.True(ConfigHelper.IsAllowEdit("index.htm"))
         Assert.True(ConfigHelper.IsAllowEdit("notes.tar.TXT"))

@@ -106,10 +106,24 @@ Public Class Browser
         Return WebUtility.HtmlDecode(Regex.Match(tag, "\s" & name & "=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value)
     End Function
 
+    ''' <summary>Form fields from name, value pairs; a value of Nothing removes the field.</summary>
+    Public Shared Function Form(ByVal ParamArray pairs As String()) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 1 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+
+    ''' <summary>The site's own code called in the test process reads the served copy's folder.</summary>
+    Public Shared Sub UseSite()
+        AppDomain.CurrentDomain.SetData(".appPath", SiteDir & "/")
+    End Sub
+
     ''' <summary>Signs in on a page that holds ucLogin as UcLogin1, then loads the page again.</summary>
     Public Function SignIn(ByVal path As String, Optional ByVal password As String = "") As String
         [Get](path)
-        Post("UcLogin1$btnLogin", New Dictionary(Of String, String) From {{"UcLogin1$txtUsername", "admin"}, {"UcLogin1$txtPassword", password}})
+        Post("UcLogin1$btnLogin", Form("UcLogin1$txtUsername", "admin", "UcLogin1$txtPassword", password))
         Return [Get](path)
     End Function
 

@@ -26,14 +26,8 @@ Public Class LogViewerTests
     ''' same Logger call; the portal page itself stays behind the licence check here.
     ''' </summary>
     Private Shared Sub Login(ByVal site As String, ByVal user As String, ByVal address As String)
-        ' Logger finds the site's folder where ASP.NET keeps it (HttpRuntime.AppDomainAppPath).
-        Dim current = AppDomain.CurrentDomain.GetData(".appPath")
-        AppDomain.CurrentDomain.SetData(".appPath", Browser.SiteDir & "/")
-        Try
-            Call New Logger(site, user, address).SaveLog()
-        Finally
-            AppDomain.CurrentDomain.SetData(".appPath", current)
-        End Try
+        Browser.UseSite()
+        Call New Logger(site, user, address).SaveLog()
     End Sub
 
     ''' <summary>Signs in, opens the log viewer and chooses the named log.</summary>

@@ -17,11 +17,6 @@ Public Class PortalTests
         SetEdition("")
     End Sub
 
-    ' Name, value pairs; Nothing removes the field.
-    Private Shared Function Form(ByVal ParamArray pairs As String()) As Dictionary(Of String, String)
-        Return Enumerable.Range(0, pairs.Length \ 2).ToDictionary(Function(i) pairs(2 * i), Function(i) pairs(2 * i + 1))
-    End Function
-
     Private Shared Function Login(ByVal b As Browser, ByVal fields As Dictionary(Of String, String)) As String
         b.Get("Default.aspx")
         Return b.Post("cmdLogin", fields)
@@ -49,7 +44,7 @@ Public Class PortalTests
         Assert.Equal(AppData("Title.txt"), b.Text("MyTitle"))
         Assert.Equal(AppData("Message.txt"), b.Text("Message"))
         Assert.Contains("lang_en_c.gif", b.Html)
-        b.Post("", Form("btnTraditionalChinese.x", "1", "btnTraditionalChinese.y", "1"))
+        b.Post("", Browser.Form("btnTraditionalChinese.x", "1", "btnTraditionalChinese.y", "1"))
         b.Get("Default.aspx")
         Assert.Equal(AppData("tw.Title.txt"), b.Text("MyTitle"))
         Assert.Equal(AppData("tw.Message.txt"), b.Text("Message"))
@@ -58,7 +53,7 @@ Public Class PortalTests
         SetEdition("1")
         b.Get("Default.aspx")
         Assert.Contains("個人版", b.Text("Message"))
-        b.Post("", Form("btnEnglish.x", "1", "btnEnglish.y", "1"))
+        b.Post("", Browser.Form("btnEnglish.x", "1", "btnEnglish.y", "1"))
         b.Get("Default.aspx")
         Assert.Contains("Free version", b.Text("Message"))
     End Sub
@@ -69,27 +64,27 @@ Public Class PortalTests
         admin.SignIn("Admin.aspx")
         SetEdition("2")
         Try
-            admin.Post("UcConfig1$btnAdd", Form("UcConfig1$txSiteName", "local", "UcConfig1$txSiteUrl", "127.0.0.1", "UcConfig1$txSitePort", FtpServer.Split(":"c)(1)))
+            admin.Post("UcConfig1$btnAdd", Browser.Form("UcConfig1$txSiteName", "local", "UcConfig1$txSiteUrl", "127.0.0.1", "UcConfig1$txSitePort", FtpServer.Split(":"c)(1)))
             b.Get("Default.aspx")
             Assert.Contains("name=""txtServer""", b.Html)
             Assert.DoesNotContain("ddlServer", b.Html)
 
-            admin.PostBack("UcConfig1$rbAllowAny$1", Form("UcConfig1$rbAllowAny", "False"))
-            Login(b, Form("txtUser", "webftp", "txtPass", "webftp"))
+            admin.PostBack("UcConfig1$rbAllowAny$1", Browser.Form("UcConfig1$rbAllowAny", "False"))
+            Login(b, Browser.Form("txtUser", "webftp", "txtPass", "webftp"))
             Assert.Equal("/listview.aspx", b.Url.AbsolutePath)
             b.Get("Default.aspx")
             Assert.DoesNotContain("txtServer", b.Html)
             Assert.DoesNotContain("ddlServer", b.Html)
 
-            admin.Post("UcConfig1$btnAdd", Form("UcConfig1$txSiteName", "other", "UcConfig1$txSiteUrl", "127.0.0.2", "UcConfig1$txSitePort", "21"))
+            admin.Post("UcConfig1$btnAdd", Browser.Form("UcConfig1$txSiteName", "other", "UcConfig1$txSiteUrl", "127.0.0.2", "UcConfig1$txSitePort", "21"))
             b.Get("Default.aspx")
             Assert.Matches("<select name=""ddlServer""[^>]*>\s*<option[^>]*>local</option>\s*<option[^>]*>other</option>\s*</select>", b.Html)
         Finally
             admin.Get("Admin.aspx")
             While admin.Html.Contains("Delete$0")
-                admin.PostBack("UcConfig1$GridView1", Form("__EVENTARGUMENT", "Delete$0"))
+                admin.PostBack("UcConfig1$GridView1", Browser.Form("__EVENTARGUMENT", "Delete$0"))
             End While
-            admin.PostBack("UcConfig1$rbAllowAny$0", Form("UcConfig1$rbAllowAny", "True"))
+            admin.PostBack("UcConfig1$rbAllowAny$0", Browser.Form("UcConfig1$rbAllowAny", "True"))
         End Try
     End Sub
 
@@ -97,14 +92,14 @@ Public Class PortalTests
     Public Sub RememberMeFillsTheFormOnTheNextVisit()
         SetEdition("2")
         Dim b As New Browser()
-        Login(b, Form("txtServer", "127.0.0.1:1", "txtUser", "joe", "txtPass", "pw", "cbPASV", Nothing, "chkCookie", "on"))
+        Login(b, Browser.Form("txtServer", "127.0.0.1:1", "txtUser", "joe", "txtPass", "pw", "cbPASV", Nothing, "chkCookie", "on"))
         b.Get("Default.aspx")
         Assert.Equal("127.0.0.1", b.Fields("txtServer"))
         Assert.Equal("joe", b.Fields("txtUser"))
         Assert.False(b.Fields.ContainsKey("cbPASV"))
         Assert.True(b.Fields.ContainsKey("chkCookie"))
 
-        b.Post("cmdLogin", Form("txtServer", "127.0.0.1:1", "chkCookie", Nothing))
+        b.Post("cmdLogin", Browser.Form("txtServer", "127.0.0.1:1", "chkCookie", Nothing))
         b.Get("Default.aspx")
         Assert.Equal("", b.Fields("txtUser"))
         Assert.True(b.Fields.ContainsKey("cbPASV"))
@@ -115,7 +110,7 @@ Public Class PortalTests
         Dim admin As New Browser(), b As New Browser()
         admin.SignIn("Admin.aspx")
         ' An empty size box leaves MaxSize, and so web.config, as they are.
-        Dim save = Sub(show As String) admin.Post("UcConfig1$btnSave", Form("UcConfig1$ddlShowIpAddr", show, "UcConfig1$txtMaxSize", ""))
+        Dim save = Sub(show As String) admin.Post("UcConfig1$btnSave", Browser.Form("UcConfig1$ddlShowIpAddr", show, "UcConfig1$txtMaxSize", ""))
         SetEdition("2")
         Try
             b.Get("Default.aspx")
@@ -142,14 +137,14 @@ Public Class PortalTests
         Directory.CreateDirectory(icons)
         File.WriteAllText(Path.Combine(icons, "txt.gif"), "")
         Try
-            Login(b, Form("txtServer", FtpServer, "txtUser", "webftp", "txtPass", "webftp"))
+            Login(b, Browser.Form("txtServer", FtpServer, "txtUser", "webftp", "txtPass", "webftp"))
             Assert.Equal("/listview.aspx", b.Url.AbsolutePath)
             Assert.Contains("<td><img src='icons/txt.gif'></td><td>notes.txt</td><td>1.50 KB</td>", b.Html)
             Assert.Contains("<td><img src='icons/fileicon.gif'></td><td>a.gif</td><td>3 Bytes</td>", b.Html)
             Assert.Contains("<td><img src='icons/foldericon.gif'></td><td>photos</td><td>&nbsp;</td>", b.Html)
             Assert.Equal(FtpServer & " webftp 127.0.0.1", LastLogRow())
 
-            Login(b, Form("txtServer", FtpServer, "txtUser", "webftp", "txtPass", "wrong"))
+            Login(b, Browser.Form("txtServer", FtpServer, "txtUser", "webftp", "txtPass", "wrong"))
             Assert.Equal("/Error.aspx", b.Url.AbsolutePath)
             Assert.StartsWith("The FTP server refused the request: 530", b.Text("lblError"))
         Finally
@@ -165,7 +160,7 @@ Public Class PortalTests
         listener.Stop()
         SetEdition("1")
         Dim b As New Browser()
-        Login(b, Form("txtServer", "127.0.0.1:" & port))
+        Login(b, Browser.Form("txtServer", "127.0.0.1:" & port))
         Assert.Equal("/Error.aspx", b.Url.AbsolutePath)
         Assert.Equal("The FTP server could not be reached. Please check the address and port.", b.Text("lblError"))
         Assert.Equal("127.0.0.1:" & port & " anonymous 127.0.0.1", LastLogRow())
