@@ -9,12 +9,10 @@ Public Class RegisterTests
     Private Const Serial As String = "WF123-ABCDE-FGHIJ-KLMNO-PQRST"
 
     ''' <summary>The served site's Info.dat, through the program's own data layer.</summary>
-    Private Class SiteData
-        Inherits DAL
-        Sub New()
-            strConn = "Data Source=" & Path.Combine(Browser.SiteDir, "App_Data", "Info.dat")
-        End Sub
-    End Class
+    Private Shared Function SiteData() As MyDAL
+        Browser.UseSite()
+        Return New MyDAL()
+    End Function
 
     Private Shared Function SignedIn() As Browser
         Dim browser As New Browser()
@@ -62,7 +60,7 @@ Public Class RegisterTests
         Assert.DoesNotContain("TextBox1", free.Html)
         free.Post("btnFstReg")
         Assert.Contains("序號 00000-00000-00000-00000-00000 註冊失敗", free.Html)
-        Assert.Equal(0, New SiteData().ExecuteGetTable("Select * from RegData").Rows.Count)
+        Assert.Equal(0, SiteData().ExecuteGetTable("Select * from RegData").Rows.Count)
         free.Get("Default.aspx")
         Assert.EndsWith("/register.aspx", free.Url.AbsolutePath)
     End Sub
@@ -76,13 +74,13 @@ Public Class RegisterTests
         manual("txtHash2") = New String("A"c, 40)
         browser.Post("btnStnReg", manual)
         Assert.Contains("請檢查序號及授權碼是否正確!!", browser.Html)
-        Assert.Equal(0, New SiteData().ExecuteGetTable("Select * from RegData").Rows.Count)
+        Assert.Equal(0, SiteData().ExecuteGetTable("Select * from RegData").Rows.Count)
     End Sub
 
     <Fact>
     Public Sub DailyCheckAtApplicationStartStoresTheServicesAnswer()
         Dim stamp = Path.Combine(Browser.SiteDir, "App_Data", "TimeStamp.txt")
-        Dim data As New SiteData()
+        Dim data = SiteData()
         Call New Browser().Get("Error.aspx")
         Dim params As New ArrayList From {New Object() {"@sn", Serial}, New Object() {"@Hash2", "stored"}}
         data.ExecuteNonQuery("Insert into RegData(SerialNo,Hash1,Hash2) values(@sn,'',@Hash2)", params, 1, Nothing)
