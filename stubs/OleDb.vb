@@ -1,7 +1,7 @@
 ' Stand-in for System.Data.OleDb, which Mono does not implement: the classes and members that
 ' DAL.vb and Logger.vb call, in the global namespace, where VB finds them before the import. The
-' Data Source of a Jet connection string names an SQLite file, and parameters bind by position,
-' as OLE DB binds them.
+' Data Source of a Jet connection string names an SQLite file, parameters bind by position, as
+' OLE DB binds them, and a DELETE may leave out FROM, as Jet allows.
 Imports System.Data
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
@@ -38,6 +38,7 @@ Public Class OleDbCommand
     Private ReadOnly _parameters As OleDbParameterCollection
 
     Public Sub New(ByVal sql As String, ByVal connection As OleDbConnection)
+        sql = Regex.Replace(sql, "^\s*Delete\s+(?!From\b)", "Delete From ", RegexOptions.IgnoreCase)
         ' Every named marker becomes a positional one: the n-th marker takes the n-th value added.
         Inner = New SqliteCommand(Regex.Replace(sql, "@\w+", "?"), connection.Inner)
         _parameters = New OleDbParameterCollection(Inner)

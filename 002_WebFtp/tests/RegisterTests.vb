@@ -77,13 +77,13 @@ Public Class RegisterTests
         Assert.Equal(0, SiteData().ExecuteGetTable("Select * from RegData").Rows.Count)
     End Sub
 
-    <Fact>
-    Public Sub DailyCheckAtApplicationStartStoresTheServicesAnswer()
+    ''' <summary>RegData as the daily check at a restart of the site leaves one stored row.</summary>
+    Private Shared Function RegDataAfterDailyCheck(ByVal serialNo As String, ByVal hash1 As String) As DataTable
         Dim stamp = Path.Combine(Browser.SiteDir, "App_Data", "TimeStamp.txt")
         Dim data = SiteData()
         Call New Browser().Get("Error.aspx")
-        Dim params As New ArrayList From {New Object() {"@sn", Serial}, New Object() {"@Hash2", "stored"}}
-        data.ExecuteNonQuery("Insert into RegData(SerialNo,Hash1,Hash2) values(@sn,'',@Hash2)", params, 1, Nothing)
+        Dim params As New ArrayList From {New Object() {"@sn", serialNo}, New Object() {"@Hash1", hash1}}
+        data.ExecuteNonQuery("Insert into RegData(SerialNo,Hash1,Hash2) values(@sn,@Hash1,'stored')", params, 1, Nothing)
         Try
             File.Delete(stamp)
             Call New Browser().Get("Restart.aspx")
@@ -93,9 +93,19 @@ Public Class RegisterTests
                 Threading.Thread.Sleep(500)
             Next
             Assert.True(File.Exists(stamp))
-            Assert.Equal("", data.ExecuteGetTable("Select Hash2 from RegData").Rows(0)(0))
+            Return data.ExecuteGetTable("Select Hash2 from RegData")
         Finally
             data.ExecuteNonQuery("Delete from RegData")
         End Try
+    End Function
+
+    <Fact>
+    Public Sub DailyCheckAtApplicationStartStoresTheServicesAnswer()
+        Assert.Equal("", RegDataAfterDailyCheck(Serial, "").Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub DailyCheckAtApplicationStartDropsAFreeRegistrationOfAnotherHost()
+        Assert.Equal(0, RegDataAfterDailyCheck("00000-00000-00000-00000-00000", "another-host").Rows.Count)
     End Sub
 End Class
