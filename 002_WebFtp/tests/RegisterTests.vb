@@ -82,8 +82,8 @@ Public Class RegisterTests
         Dim stamp = Path.Combine(Browser.SiteDir, "App_Data", "TimeStamp.txt")
         Dim data = SiteData()
         Call New Browser().Get("Error.aspx")
-        Dim params As New ArrayList From {New Object() {"@sn", serialNo}, New Object() {"@Hash1", hash1}}
-        data.ExecuteNonQuery("Insert into RegData(SerialNo,Hash1,Hash2) values(@sn,@Hash1,'stored')", params, 1, Nothing)
+        Dim params As New ArrayList From {New Object() {"@sn", serialNo}, New Object() {"@Hash1", hash1}, New Object() {"@Hash2", "stored"}}
+        data.ExecuteNonQuery("Insert into RegData(SerialNo,Hash1,Hash2) values(@sn,@Hash1,@Hash2)", params, 1, Nothing)
         Try
             File.Delete(stamp)
             Call New Browser().Get("Restart.aspx")
