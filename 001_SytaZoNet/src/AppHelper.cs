@@ -25,7 +25,7 @@ namespace SytaZo.Net
 				
 				strErrorS +="1";
 				HttpCookie lc = ctx.Request.Cookies["DefaultLanguage"];				
-				if(lc!=null) 
+				if(lc!=null && l.ContainsKey(lc.Value.ToLower())) 
 				{
 					lan = lc.Value.ToLower();
 					strErrorS +="2";
@@ -34,7 +34,7 @@ namespace SytaZo.Net
 				{
 					strErrorS +="3";
 					// The first browser language that matches a loaded file wins, else en-us; the
-					// cookie keeps that choice afterwards.
+					// cookie keeps that choice afterwards and replaces one that names no file.
 					string[] ss = ctx.Request.UserLanguages;
 					
 					strErrorS +="4";
@@ -54,7 +54,7 @@ namespace SytaZo.Net
 					strErrorS +="6";
 					lc = new HttpCookie("DefaultLanguage",lan);
 					ctx.Response.Cookies.Add(lc);
-					ctx.Request.Cookies.Add(lc);
+					ctx.Request.Cookies.Set(lc);
 					strErrorS +="7";
 				}
 				strErrorS +="8";
@@ -111,20 +111,26 @@ namespace SytaZo.Net
 		{
 			Hashtable t = new Hashtable();
 			StreamReader sr = new StreamReader(f.OpenRead());
-			string strline = sr.ReadLine();
-			while(strline!=null)
+			try
 			{
-				if(strline!=null&(strline.IndexOf("=")>0))
+				string strline = sr.ReadLine();
+				while(strline!=null)
 				{
-					strline = strline.Replace("\t","");
-					string[] strs = new string[2];
-					strs[0] = strline.Remove(strline.IndexOf("="));
-					strs[1] = strline.Substring(strline.IndexOf("=")+1);
-					t.Add(strs[0].ToLower().Trim(),strs[1].Trim());
+					if(strline!=null&(strline.IndexOf("=")>0))
+					{
+						strline = strline.Replace("\t","");
+						string[] strs = new string[2];
+						strs[0] = strline.Remove(strline.IndexOf("="));
+						strs[1] = strline.Substring(strline.IndexOf("=")+1);
+						t.Add(strs[0].ToLower().Trim(),strs[1].Trim());
+					}
+					strline = sr.ReadLine();
 				}
-				strline = sr.ReadLine();
 			}
-			sr.Close();
+			finally
+			{
+				sr.Close();
+			}
 			return t;
 		}
 	}

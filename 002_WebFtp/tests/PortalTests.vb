@@ -178,6 +178,12 @@ Public Class PortalTests
         Dim other As New Browser() With {.Language = "fr"}
         other.Get("Error.aspx")
         Assert.Equal("An unknown error has occurred. Please sign in again.", other.Text("lblError"))
+
+        ' A cookie that names a language with no file gives way to the browser's language.
+        Dim stale As New Browser() With {.Language = "zh-TW"}
+        stale.Cookies.Add(New Uri(Browser.Site), New Net.Cookie("DefaultLanguage", "fr"))
+        stale.Get("Error.aspx")
+        Assert.Equal("發生未知的錯誤，請重新登入。", stale.Text("lblError"))
     End Sub
 
     <Fact>
