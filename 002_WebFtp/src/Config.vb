@@ -6,14 +6,14 @@ Imports AppHelper
 Public Class Config
     Public Shared Function GetValue(ByVal key As String) As String
         ' Cached entries are keyed "Config-" plus the setting name, so a hit skips the database
-        ' entirely until the entry expires or Modify removes it.
+        ' entirely until the entry expires or Modify or Delete removes it.
         If Not HttpRuntime.Cache("Config-" & key) Is Nothing Then Return HttpRuntime.Cache("Config-" & key)
         Dim RetVal As String
         Dim objDb As New MyDAL
         Dim lstParm As New ArrayList
         lstPARM.add(New Object(){"cKey", key})
-        ' Formatting through "{0}" turns a missing row, a DBNull value or a failed query into "",
-        ' because ExecuteScalar returns Nothing on any error.
+        ' Formatting through "{0}" turns a missing row or a DBNull value into ""; a failed query
+        ' throws, so nothing is cached.
         RetVal = String.Format("{0}", ObjDb.ExecuteScalar("Select cValue from Config Where cKey=@cKey", lstPARM))
         ' An empty stored value gets the built-in default just like a missing row does.
         If RetVal = "" Then
@@ -77,6 +77,7 @@ Public Class Config
         Dim lstParm As New ArrayList
         lstPARM.add(New Object(){"cKey", key})
         objDb.ExecuteNonQuery("Delete from Config Where cKey=@cKey", lstPARM, 1)
+        HttpRuntime.Cache.Remove("Config-" & key)
     End Sub
 
     Public Shared Function ModifyMaxRequestLength(ByVal strvalue As Integer) As Boolean
@@ -86,11 +87,13 @@ Public Class Config
         webConfig = WebConfigurationManager.OpenWebConfiguration(HttpContext.Current.Request.ApplicationPath)
         Dim httpRuntime As HttpRuntimeSection
         httpRuntime = webConfig.GetSection("system.web/httpRuntime")
+        Dim oldLength As Integer = httpRuntime.MaxRequestLength
         httpRuntime.MaxRequestLength = strvalue
         Try
             webConfig.Save()
+            ModifyMaxRequestLength = True
         Catch ex As Exception
-            If strvalue > httpRuntime.MaxRequestLength Then
+            If strvalue <> oldLength Then
                 AppHelper.Msgbox(ex.Message, False)
             End If
         End Try

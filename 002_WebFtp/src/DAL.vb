@@ -39,8 +39,11 @@ Public MustInherit Class DAL
         If cnn.State = ConnectionState.Closed Then cnn.Open()
         Dim dt As New DataTable
         Dim adp As New OleDbDataAdapter(cmd)
-        adp.Fill(dt)
-        cnn.Close()
+        Try
+            adp.Fill(dt)
+        Finally
+            cnn.Close()
+        End Try
         Return dt
     End Function
 
@@ -78,9 +81,11 @@ Public MustInherit Class DAL
         Dim cnn As New OleDbConnection(strConn)
         Dim cmd As New OleDbCommand(sql, cnn)
         If cnn.State = ConnectionState.Closed Then cnn.Open()
-        Dim xx As Integer = cmd.ExecuteNonQuery
-        cnn.Close()
-        Return xx
+        Try
+            Return cmd.ExecuteNonQuery
+        Finally
+            cnn.Close()
+        End Try
     End Function
 
     ''' <summary>
@@ -121,19 +126,17 @@ Public MustInherit Class DAL
     End Function
 
     Public Function ExecuteScalar(ByVal sql As String, ByVal parm As ArrayList) As Object
+        Dim cnn As New OleDbConnection(strConn)
         Try
-            Dim cnn As New OleDbConnection(strConn)
             Dim cmd As New OleDbCommand(sql, cnn)
             For i As Integer = 0 To parm.Count - 1
                 cmd.Parameters.AddWithValue(parm(i)(0), parm(i)(1))
             Next
             If cnn.State = ConnectionState.Closed Then cnn.Open()
             Dim rs As Object = cmd.ExecuteScalar
-            cnn.Close()
-            cnn = Nothing
             Return rs
-        Catch ex As Exception
-            Return Nothing
+        Finally
+            cnn.Close()
         End Try
     End Function
 
@@ -141,9 +144,11 @@ Public MustInherit Class DAL
         Dim cnn As New OleDbConnection(strConn)
         Dim cmd As New OleDbCommand(sql, cnn)
         If cnn.State = ConnectionState.Closed Then cnn.Open()
-        Dim rs As Object = cmd.ExecuteScalar
-        cnn.Close()
-        Return rs
+        Try
+            Return cmd.ExecuteScalar
+        Finally
+            cnn.Close()
+        End Try
     End Function
 
 

@@ -97,6 +97,7 @@ Public Class Logger
             con.Close()
         Catch ex As Exception
         Finally
+            con.Close()
             con = Nothing
         End Try
         Return Num

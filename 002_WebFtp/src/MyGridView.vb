@@ -97,7 +97,7 @@ System.Configuration.DefaultSettingValueAttribute("True")> _
                     pagerControl = IIf(pageNum = currentPage, BuildSpan(linkText, ""), BuildLinkButton(pageNum - 1, linkText, "Page", linkText))
                     anyPadding.Controls.Add(pagerControl)
                     If pageNum < pageCount Then
-                        anyPadding.Controls.Add(New LiteralControl("|"))
+                        anyPadding.Controls.Add(New LiteralControl(NumberSeparatorLiteral))
                     End If
                     anyPadding.Controls.Add(New LiteralControl(vbCrLf))
                     printedSeparator = True

@@ -43,8 +43,9 @@ Public Class ucConfig
                 Config.Modify("ShowIpAddr", ddlShowIpAddr.SelectedValue)
             End If
 
+            Dim number As Integer
             If txtM_Port.Text <> h("m_Port") Then
-                If IsNumeric(txtM_Port.Text) Then
+                If Integer.TryParse(txtM_Port.Text, number) AndAlso number >= 1 AndAlso number <= 65535 Then
                     Config.Modify("m_Port", txtM_Port.Text)
                 Else
                     AppHelper.Msgbox("值需為 1~65535 範圍間的整數值", True)
@@ -60,7 +61,7 @@ Public Class ucConfig
             End If
 
             If txtMaxSize.Text <> h("MaxSize") Then
-                If IsNumeric(txtMaxSize.Text) Then
+                If Integer.TryParse(txtMaxSize.Text, number) AndAlso number >= 1 AndAlso number <= 102400 Then
                     Config.Modify("MaxSize", txtMaxSize.Text)
                     Config.ModifyMaxRequestLength(CInt(txtMaxSize.Text))
                 Else
@@ -90,7 +91,8 @@ Public Class ucConfig
     End Sub
 
     Protected Sub btnAdd_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnAdd.Click
-        If Not IsNumeric(txSitePort.Text) Then
+        Dim number As Integer
+        If Not (Integer.TryParse(txSitePort.Text, number) AndAlso number >= 1 AndAlso number <= 65535) Then
             AppHelper.Msgbox("值需為 1~65535 範圍間的整數值", True)
             Exit Sub
         End If

@@ -124,8 +124,10 @@ Public Class ucLogViewer
 
             Dim strFormat As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0}"
             ' GetTempFileName creates the .tmp file, so changing the extension gives a path that
-            ' does not exist yet, which CompactDatabase needs as its target.
-            Dim tmpDataFile As String = Path.GetTempFileName.Replace(".tmp", ".log")
+            ' does not exist yet, which CompactDatabase needs as its target. The .tmp file goes
+            ' once the compacted copy is in place.
+            Dim tmpFile As String = Path.GetTempFileName
+            Dim tmpDataFile As String = tmpFile.Replace(".tmp", ".log")
 
             vArgs = New Object() {String.Format(strFormat, strFile), _
                           String.Format(strFormat, tmpDataFile)}
@@ -135,6 +137,7 @@ Public Class ucLogViewer
             ' The original is deleted first because File.Move does not overwrite an existing file.
             File.Delete(strFile)
             File.Move(tmpDataFile, strFile)
+            File.Delete(tmpFile)
 
             If System.Runtime.InteropServices.Marshal.IsComObject(oJRO) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oJRO)
             oJRO = Nothing

@@ -19,12 +19,14 @@ Public Class ucMessage
     ''' </summary>
     Protected Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
         Try
-            Dim tw = New StreamWriter(Server.MapPath("App_Data/tw.Message.txt"), False, System.Text.Encoding.UTF8)
-            Dim en = New StreamWriter(Server.MapPath("App_Data/Message.txt"), False, System.Text.Encoding.UTF8)
-            tw.Write(twMessage.Text)
-            en.Write(enMessage.Text)
-            tw.Close()
-            en.Close()
+            Using tw = New StreamWriter(Server.MapPath("App_Data/tw.Message.txt"), False, System.Text.Encoding.UTF8)
+                Using en = New StreamWriter(Server.MapPath("App_Data/Message.txt"), False, System.Text.Encoding.UTF8)
+                    tw.Write(twMessage.Text)
+                    en.Write(enMessage.Text)
+                    tw.Close()
+                    en.Close()
+                End Using
+            End Using
 
             AppHelper.Msgbox("修改成功!!", True)
         Catch ex As Exception
@@ -37,13 +39,15 @@ Public Class ucMessage
     ''' throws here, because this method has no catch.
     ''' </summary>
     Private Sub Page_PreRender(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.PreRender
-        Dim tw = New StreamReader(Server.MapPath("App_Data/tw.Message.txt"), System.Text.Encoding.UTF8)
-        Dim en = New StreamReader(Server.MapPath("App_Data/Message.txt"), System.Text.Encoding.UTF8)
-        twMessage.Text = tw.ReadToEnd()
-        enMessage.Text = en.ReadToEnd()
+        Using tw = New StreamReader(Server.MapPath("App_Data/tw.Message.txt"), System.Text.Encoding.UTF8)
+            Using en = New StreamReader(Server.MapPath("App_Data/Message.txt"), System.Text.Encoding.UTF8)
+                twMessage.Text = tw.ReadToEnd()
+                enMessage.Text = en.ReadToEnd()
 
-        tw.Close()
-        en.Close()
+                tw.Close()
+                en.Close()
+            End Using
+        End Using
 
     End Sub
 End Class

@@ -18,12 +18,14 @@ Public Class ucTitle
     ''' </summary>
     Protected Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
         Try
-            Dim tw = New StreamWriter(Server.MapPath("App_Data/tw.Title.txt"), False, System.Text.Encoding.UTF8)
-            Dim en = New StreamWriter(Server.MapPath("App_Data/Title.txt"), False, System.Text.Encoding.UTF8)
-            tw.Write(twTitle.Text)
-            en.Write(enTitle.Text)
-            tw.Close()
-            en.Close()
+            Using tw = New StreamWriter(Server.MapPath("App_Data/tw.Title.txt"), False, System.Text.Encoding.UTF8)
+                Using en = New StreamWriter(Server.MapPath("App_Data/Title.txt"), False, System.Text.Encoding.UTF8)
+                    tw.Write(twTitle.Text)
+                    en.Write(enTitle.Text)
+                    tw.Close()
+                    en.Close()
+                End Using
+            End Using
 
             AppHelper.Msgbox("修改成功!!", True)
         Catch ex As Exception
@@ -36,13 +38,15 @@ Public Class ucTitle
     ''' here, because this method has no catch.
     ''' </summary>
     Private Sub Page_PreRender(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.PreRender
-        Dim tw = New StreamReader(Server.MapPath("App_Data/tw.Title.txt"), System.Text.Encoding.UTF8)
-        Dim en = New StreamReader(Server.MapPath("App_Data/Title.txt"), System.Text.Encoding.UTF8)
-        twTitle.Text = tw.ReadToEnd()
-        enTitle.Text = en.ReadToEnd()
+        Using tw = New StreamReader(Server.MapPath("App_Data/tw.Title.txt"), System.Text.Encoding.UTF8)
+            Using en = New StreamReader(Server.MapPath("App_Data/Title.txt"), System.Text.Encoding.UTF8)
+                twTitle.Text = tw.ReadToEnd()
+                enTitle.Text = en.ReadToEnd()
 
-        tw.Close()
-        en.Close()
+                tw.Close()
+                en.Close()
+            End Using
+        End Using
 
     End Sub
 End Class

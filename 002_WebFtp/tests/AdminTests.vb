@@ -68,6 +68,20 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub AWebConfigThatCannotBeSavedShowsWhy()
+        Dim b = Admin(), webConfig = Path.Combine(Browser.SiteDir, "web.config")
+        Diagnostics.Process.Start("chattr", "+i " & webConfig).WaitForExit()
+        Try
+            b.Post("UcConfig1$btnSave", Browser.Form("UcConfig1$txtMaxSize", "2048"))
+            Assert.Contains("web.config", Message(b))
+        Finally
+            Diagnostics.Process.Start("chattr", "-i " & webConfig).WaitForExit()
+            Browser.UseSite()
+            Config.Delete("MaxSize")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ANewPasswordIsStoredHashedAndThenNeededToSignIn()
         Dim b = Admin()
         Try
@@ -167,10 +181,18 @@ Public Class AdminTests
             Assert.Equal("2121", Config.GetValue("m_Port"))
             ' The update binds the value before the key, by position.
             Config.Modify("m_Port", "2222")
+            ' A read that fails throws and leaves no default in the cache.
+            Dim data = Path.Combine(Browser.SiteDir, "App_Data", "Info.dat"), saved = File.ReadAllBytes(data)
+            File.WriteAllText(data, "unreadable")
+            Try
+                Assert.ThrowsAny(Of Exception)(Function() Config.GetValue("m_Port"))
+            Finally
+                File.WriteAllBytes(data, saved)
+            End Try
             Assert.Equal("2222", Config.GetValue("m_Port"))
-            ' The cached value goes once the change of the data file is seen.
+            ' Delete drops the cached value.
             Config.Delete("m_Port")
-            Assert.True(Threading.SpinWait.SpinUntil(Function() Config.GetValue("m_Port") = "21", 5000))
+            Assert.Equal("21", Config.GetValue("m_Port"))
         Finally
             Config.Delete("m_Port")
         End Try
