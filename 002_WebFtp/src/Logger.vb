@@ -94,7 +94,6 @@ Public Class Logger
             al.Add(New Object(1) {"@username", Username})
             al.Add(New Object(1) {"@IpAddress", IpAddress})
             ExecuteNonQuery(con, sSql, al)
-            con.Close()
         Catch ex As Exception
         Finally
             con.Close()

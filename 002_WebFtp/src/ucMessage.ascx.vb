@@ -23,8 +23,6 @@ Public Class ucMessage
                 Using en = New StreamWriter(Server.MapPath("App_Data/Message.txt"), False, System.Text.Encoding.UTF8)
                     tw.Write(twMessage.Text)
                     en.Write(enMessage.Text)
-                    tw.Close()
-                    en.Close()
                 End Using
             End Using
 
@@ -43,9 +41,6 @@ Public Class ucMessage
             Using en = New StreamReader(Server.MapPath("App_Data/Message.txt"), System.Text.Encoding.UTF8)
                 twMessage.Text = tw.ReadToEnd()
                 enMessage.Text = en.ReadToEnd()
-
-                tw.Close()
-                en.Close()
             End Using
         End Using
 

@@ -22,8 +22,6 @@ Public Class ucTitle
                 Using en = New StreamWriter(Server.MapPath("App_Data/Title.txt"), False, System.Text.Encoding.UTF8)
                     tw.Write(twTitle.Text)
                     en.Write(enTitle.Text)
-                    tw.Close()
-                    en.Close()
                 End Using
             End Using
 
@@ -42,9 +40,6 @@ Public Class ucTitle
             Using en = New StreamReader(Server.MapPath("App_Data/Title.txt"), System.Text.Encoding.UTF8)
                 twTitle.Text = tw.ReadToEnd()
                 enTitle.Text = en.ReadToEnd()
-
-                tw.Close()
-                en.Close()
             End Using
         End Using
 
