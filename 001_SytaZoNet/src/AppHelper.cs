@@ -16,28 +16,23 @@ namespace SytaZo.Net
 		{
 			HttpContext ctx = HttpContext.Current;    
 			string str = "";
-			string strErrorS = "0";
 			try
 			{
-				Hashtable l = GetSupportslans(ctx);
+				Hashtable l = GetSupportedLanguages(ctx);
 				string lan = "";
                 
 				
-				strErrorS +="1";
 				HttpCookie lc = ctx.Request.Cookies["DefaultLanguage"];				
 				if(lc!=null && l.ContainsKey(lc.Value.ToLower())) 
 				{
 					lan = lc.Value.ToLower();
-					strErrorS +="2";
 				}
 				else
 				{
-					strErrorS +="3";
 					// The first browser language that matches a loaded file wins, else en-us; the
 					// cookie keeps that choice afterwards and replaces one that names no file.
 					string[] ss = ctx.Request.UserLanguages;
 					
-					strErrorS +="4";
 					if(ss!=null)
 					{
 						foreach(string s in ss)
@@ -49,40 +44,29 @@ namespace SytaZo.Net
 							}
 						}
 					}
-					strErrorS +="5";
 					if(lan=="") lan="en-us";
-					strErrorS +="6";
 					lc = new HttpCookie("DefaultLanguage",lan);
 					ctx.Response.Cookies.Add(lc);
 					ctx.Request.Cookies.Set(lc);
-					strErrorS +="7";
 				}
-				strErrorS +="8";
 				Hashtable t = (Hashtable)l[lan];
-				strErrorS +="9";
-				strErrorS+="[lan="+lan+"]";
-				strErrorS+="[key.ToLower()="+key.ToLower()+"]";
 				if( t.ContainsKey(key.ToLower()))
 				{
-					strErrorS +="a";
 					str = (string) t[key.ToLower()];
 				}
 				else
 				{
-					strErrorS +="b";
-					str = string.Format("{0}",key);
+					str = key;
 				} 
-				strErrorS +="c";
 			}
 			catch(Exception e)
 			{
-				strErrorS +="d";
 				throw e;
 			}
 			return str;
 		}
 
-		private static Hashtable GetSupportslans(HttpContext con)
+		private static Hashtable GetSupportedLanguages(HttpContext con)
 		{
 			// Keys are file names before the first dot, so en-us.txt gives en-us. The table is
 			// dropped after five idle minutes or when the folder changes.
