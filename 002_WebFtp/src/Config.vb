@@ -11,10 +11,10 @@ Public Class Config
         Dim RetVal As String
         Dim objDb As New MyDAL
         Dim lstParm As New ArrayList
-        lstPARM.add(New Object(){"cKey", key})
+        lstParm.Add(New Object(){"cKey", key})
         ' Formatting through "{0}" turns a missing row or a DBNull value into ""; a failed query
         ' throws, so nothing is cached.
-        RetVal = String.Format("{0}", ObjDb.ExecuteScalar("Select cValue from Config Where cKey=@cKey", lstPARM))
+        RetVal = String.Format("{0}", objDb.ExecuteScalar("Select cValue from Config Where cKey=@cKey", lstParm))
         ' An empty stored value gets the built-in default just like a missing row does.
         If RetVal = "" Then
             Select Case key
@@ -53,20 +53,20 @@ Public Class Config
     Public Shared Sub Modify(ByVal key As String, ByVal value As String)
         Dim objDb As New MyDAL
         Dim lstParm As New ArrayList
-        lstPARM.add(New Object(){"cKey", key})
-        Dim Count As DataTable = objDb.ExecuteGetTable("Select * from Config Where cKey=@cKey", lstPARM)
+        lstParm.Add(New Object(){"cKey", key})
+        Dim existing As DataTable = objDb.ExecuteGetTable("Select * from Config Where cKey=@cKey", lstParm)
         Try
-            If Count.Rows.Count > 0 Then
+            If existing.Rows.Count > 0 Then
                 ' In the update, @cValue comes before @cKey, so the value goes first.
-                lstPARM.Insert(0, New Object(){"value", value})
-                objDb.ExecuteNonQuery("Update Config Set cValue=@cValue Where cKey=@cKey", lstPARM, 1)
+                lstParm.Insert(0, New Object(){"value", value})
+                objDb.ExecuteNonQuery("Update Config Set cValue=@cValue Where cKey=@cKey", lstParm, 1)
             Else
                 ' In the insert, cKey comes before cValue, so the value is appended after the key.
-                lstPARM.add(New Object(){"value", value})
-                objDb.ExecuteNonQuery("Insert into Config(cKey,cValue) values(@cKey,@cValue)", lstPARM, 1)
+                lstParm.Add(New Object(){"value", value})
+                objDb.ExecuteNonQuery("Insert into Config(cKey,cValue) values(@cKey,@cValue)", lstParm, 1)
             End If
         Finally
-            If Not Count Is Nothing Then Count.Dispose()
+            If Not existing Is Nothing Then existing.Dispose()
         End Try
         ' Dropping the cached entry makes the next GetValue read the new value.
         HttpRuntime.Cache.Remove("Config-" & key)
@@ -75,12 +75,12 @@ Public Class Config
     Public Shared Sub Delete(ByVal key As String)
         Dim objDb As New MyDAL
         Dim lstParm As New ArrayList
-        lstPARM.add(New Object(){"cKey", key})
-        objDb.ExecuteNonQuery("Delete from Config Where cKey=@cKey", lstPARM, 1)
+        lstParm.Add(New Object(){"cKey", key})
+        objDb.ExecuteNonQuery("Delete from Config Where cKey=@cKey", lstParm, 1)
         HttpRuntime.Cache.Remove("Config-" & key)
     End Sub
 
-    Public Shared Function ModifyMaxRequestLength(ByVal strvalue As Integer) As Boolean
+    Public Shared Function ModifyMaxRequestLength(ByVal length As Integer) As Boolean
         Dim webConfig As System.Configuration.Configuration
         ' Saving web.config restarts the web application. MaxRequestLength is measured in
         ' kilobytes.
@@ -88,12 +88,12 @@ Public Class Config
         Dim httpRuntime As HttpRuntimeSection
         httpRuntime = webConfig.GetSection("system.web/httpRuntime")
         Dim oldLength As Integer = httpRuntime.MaxRequestLength
-        httpRuntime.MaxRequestLength = strvalue
+        httpRuntime.MaxRequestLength = length
         Try
             webConfig.Save()
             ModifyMaxRequestLength = True
         Catch ex As Exception
-            If strvalue <> oldLength Then
+            If length <> oldLength Then
                 AppHelper.Msgbox(ex.Message, False)
             End If
         End Try
