@@ -4,9 +4,9 @@ Public Class ConfigHelper
             Dim rs As New ArrayList
             ' Each row becomes one site keyed by Num. When Sitename is empty, the url is shown as
             ' the name.
-            Dim sem As DataTable = MySites.GetSites()
-            For i As Integer = 0 To sem.Rows.Count - 1
-                With sem.Rows(i)
+            Dim table As DataTable = MySites.GetSites()
+            For i As Integer = 0 To table.Rows.Count - 1
+                With table.Rows(i)
                     Dim key As String = .Item("Num")
                     If .Item("Sitename") <> "" Then
                         rs.Add(New site(key, .Item("Sitename"), .Item("Siteurl"), .Item("Siteport")))

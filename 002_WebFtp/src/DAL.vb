@@ -112,9 +112,9 @@ Public MustInherit Class DAL
             cmd.Parameters.AddWithValue(parm(i)(0), parm(i)(1))
         Next
         If cnn.State = ConnectionState.Closed Then cnn.Open()
-        Dim xx As Integer
+        Dim rows As Integer
         Try
-            xx = cmd.ExecuteNonQuery
+            rows = cmd.ExecuteNonQuery
         Catch ex As Exception
             ' Outside a transaction, errors are swallowed and 0 is returned.
             If Not transaction Is Nothing Then Throw ex
@@ -122,7 +122,7 @@ Public MustInherit Class DAL
         If transaction Is Nothing Then cnn.Close()
         ' The wait is in milliseconds and happens after every call, including failed ones.
         Thread.Sleep(wait)
-        Return xx
+        Return rows
     End Function
 
     Public Function ExecuteScalar(ByVal sql As String, ByVal parm As ArrayList) As Object
@@ -133,8 +133,7 @@ Public MustInherit Class DAL
                 cmd.Parameters.AddWithValue(parm(i)(0), parm(i)(1))
             Next
             If cnn.State = ConnectionState.Closed Then cnn.Open()
-            Dim rs As Object = cmd.ExecuteScalar
-            Return rs
+            Return cmd.ExecuteScalar
         Finally
             cnn.Close()
         End Try
