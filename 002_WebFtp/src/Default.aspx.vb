@@ -120,7 +120,7 @@ Partial Public Class _Default
 
     Protected Sub cmdLogin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLogin.Click
         Dim intPort As Integer
-        Dim strServer, strCookieText As String
+        Dim strSiteUrl As String
         Try
             intPort = Config.GetValue("m_Port")
 
@@ -160,22 +160,22 @@ Partial Public Class _Default
                     Me.Page.Response.Cookies("SytaZo_FtpClient").Expires = Date.Now.AddMonths(-1)
                 End If
             End If
-            strCookieText = ""
+            strSiteUrl = ""
             If (txtServer.Text.IndexOf(":")) > 0 Then
-                Dim serverInfo() As String = txtServer.Text.Split(Chr(58))
+                Dim serverInfo() As String = txtServer.Text.Split(":")
                 Me.Page.Session.Add("server", serverInfo(0))
                 Me.Page.Session.Add("m_Port", serverInfo(1))
-                strCookieText = String.Format("{0}:{1}", serverInfo(0), serverInfo(1))
+                strSiteUrl = String.Format("{0}:{1}", serverInfo(0), serverInfo(1))
             Else
                 Me.Page.Session.Add("server", txtServer.Text)
                 Me.Page.Session.Add("m_Port", intPort)
-                strCookieText = String.Format("{0}:{1}", txtServer.Text, intPort)
+                strSiteUrl = String.Format("{0}:{1}", txtServer.Text, intPort)
             End If
 
             Me.Page.Session.Add("user", txtUser.Text)
             Me.Page.Session.Add("pass", txtPass.Text)
             Me.Page.Session.Add("pasv", cbPASV.Checked)
-            Dim logFile As New Logger(strCookieText, txtUser.Text, Request.UserHostAddress)
+            Dim logFile As New Logger(strSiteUrl, txtUser.Text, Request.UserHostAddress)
 
             logFile.SaveLog()
 

@@ -5,7 +5,7 @@ Partial Public Class _error
         If Me.Page.Session("error") IsNot Nothing Then
             'Create the Exception Object from the Session.
             Dim ex As Exception = CType(Me.Page.Session("error"), Exception)
-            lblError.Text = ex.Message.ToString()
+            lblError.Text = ex.Message
 
 
             'Call the displayMessage to get the Custom message for the Exception.
