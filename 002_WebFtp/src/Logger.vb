@@ -47,11 +47,9 @@ Public Class Logger
                 outStream.Close()
             End If
         End If
-        With Me
-            .strConn = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _
-                 FullDBPath & ";Jet OLEDB:Database Password=" & strPassword & _
-                  ";User ID=" & strLogin
-        End With
+        strConn = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _
+             FullDBPath & ";Jet OLEDB:Database Password=" & strPassword & _
+              ";User ID=" & strLogin
     End Sub
     Public Function SaveAndCreateNewLog() As String
         Dim NewName As String
@@ -89,7 +87,6 @@ Public Class Logger
             sSql = "Insert into SystemLog([SiteUrl],[username],[IpAddress]) values(@SiteUrl,@username,@IpAddress)"
             al = New ArrayList
             con.Open()
-            al.Clear()
             al.Add(New Object(1) {"@SiteUrl", SiteUrl})
             al.Add(New Object(1) {"@username", Username})
             al.Add(New Object(1) {"@IpAddress", IpAddress})

@@ -73,21 +73,21 @@ System.Configuration.DefaultSettingValueAttribute("True")> _
 
         Dim DoPaging As Boolean = (pageCount > 1)
         If DoPaging Then
-            Dim anyPadding As HtmlGenericControl = New HtmlGenericControl("div")
-            anyPadding.Attributes.Add("class", "pagebar")
-            cell.Controls.Add(anyPadding)
+            Dim pageBar As HtmlGenericControl = New HtmlGenericControl("div")
+            pageBar.Attributes.Add("class", "pagebar")
+            cell.Controls.Add(pageBar)
             ' Vary on the inclusion of first & last buttons and the number of numeric buttons.
             Dim lowerPageBoundary As Integer = CType(currentPage - midPoint / 2, Integer)
             Dim upperPageBoundary As Integer = CInt(IIf(lowerPageBoundary > 0, lowerPageBoundary, 1) + midPoint)
             ' This is the first clickable.
             Dim pagerControl As Control
             pagerControl = BuildImageButton(0, Me.PagerSettings.FirstPageImageUrl, "Page", "First", currentPage > 1)
-            anyPadding.Controls.Add(pagerControl)
-            anyPadding.Controls.Add(New LiteralControl(" " + vbCrLf))
+            pageBar.Controls.Add(pagerControl)
+            pageBar.Controls.Add(New LiteralControl(" " + vbCrLf))
             ' this is the Prev page clickable element.
             pagerControl = BuildImageButton(currentPage - 2, Me.PagerSettings.PreviousPageImageUrl, "Page", "Prev", currentPage > 1)
-            anyPadding.Controls.Add(pagerControl)
-            anyPadding.Controls.Add(New LiteralControl(" " + vbCrLf))
+            pageBar.Controls.Add(pagerControl)
+            pageBar.Controls.Add(New LiteralControl(" " + vbCrLf))
             ' this is the numeric part of the pager. First build the paging.
             Dim printedSeparator As Boolean = True
             ' used to determine separator logic.
@@ -95,26 +95,26 @@ System.Configuration.DefaultSettingValueAttribute("True")> _
                 If (pageNum > lowerPageBoundary And pageNum < upperPageBoundary) Then
                     Dim linkText As String = pageNum.ToString(CultureInfo.InvariantCulture)
                     pagerControl = IIf(pageNum = currentPage, BuildSpan(linkText, ""), BuildLinkButton(pageNum - 1, linkText, "Page", linkText))
-                    anyPadding.Controls.Add(pagerControl)
+                    pageBar.Controls.Add(pagerControl)
                     If pageNum < pageCount Then
-                        anyPadding.Controls.Add(New LiteralControl(NumberSeparatorLiteral))
+                        pageBar.Controls.Add(New LiteralControl(NumberSeparatorLiteral))
                     End If
-                    anyPadding.Controls.Add(New LiteralControl(vbCrLf))
+                    pageBar.Controls.Add(New LiteralControl(vbCrLf))
                     printedSeparator = True
                 Else
                     If printedSeparator Then
                         pagerControl = BuildSpan("...", Nothing)
-                        anyPadding.Controls.Add(pagerControl)
+                        pageBar.Controls.Add(pagerControl)
                         printedSeparator = False
                     End If
                 End If
             Next
             pagerControl = BuildImageButton(currentPage, Me.PagerSettings.NextPageImageUrl, "Page", "Next", currentPage < pageCount)
-            anyPadding.Controls.Add(pagerControl)
-            anyPadding.Controls.Add(New LiteralControl(" " + vbCrLf))
+            pageBar.Controls.Add(pagerControl)
+            pageBar.Controls.Add(New LiteralControl(" " + vbCrLf))
             pagerControl = BuildImageButton(pageCount, Me.PagerSettings.LastPageImageUrl, "Page", "Last", currentPage < pageCount)
-            anyPadding.Controls.Add(pagerControl)
-            anyPadding.Controls.Add(New LiteralControl(" " + vbCrLf))
+            pageBar.Controls.Add(pagerControl)
+            pageBar.Controls.Add(New LiteralControl(" " + vbCrLf))
         Else
             ' don't build a pager.
         End If
@@ -153,7 +153,7 @@ System.Configuration.DefaultSettingValueAttribute("True")> _
     End Function
 
     Private Function ParentBuildCallbackArgument(ByVal pageIndex As Integer) As String
-        Dim theMethodInfo2 As System.Reflection.MethodInfo = GetType(GridView).GetMethod("BuildCallbackArgument", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, New Type() {GetType(Integer)}, Nothing)
-        Return DirectCast(theMethodInfo2?.Invoke(Me, New Object() {pageIndex}), String)
+        Dim method As System.Reflection.MethodInfo = GetType(GridView).GetMethod("BuildCallbackArgument", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, New Type() {GetType(Integer)}, Nothing)
+        Return DirectCast(method?.Invoke(Me, New Object() {pageIndex}), String)
     End Function
 End Class

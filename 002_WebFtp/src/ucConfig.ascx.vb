@@ -34,17 +34,17 @@ Public Class ucConfig
         Try
             Dim dt As DataTable = db.ExecuteGetTable("Select * from Config")
 
-            Dim h As New Hashtable
+            Dim stored As New Hashtable
             For i As Integer = 0 To dt.Rows.Count - 1
-                h.Add(dt.Rows(i).Item(0), dt.Rows(i).Item(1))
+                stored.Add(dt.Rows(i).Item(0), dt.Rows(i).Item(1))
             Next
 
-            If ddlShowIpAddr.SelectedValue <> h("ShowIpAddr") Then
+            If ddlShowIpAddr.SelectedValue <> stored("ShowIpAddr") Then
                 Config.Modify("ShowIpAddr", ddlShowIpAddr.SelectedValue)
             End If
 
             Dim number As Integer
-            If txtM_Port.Text <> h("m_Port") Then
+            If txtM_Port.Text <> stored("m_Port") Then
                 If Integer.TryParse(txtM_Port.Text, number) AndAlso number >= 1 AndAlso number <= 65535 Then
                     Config.Modify("m_Port", txtM_Port.Text)
                 Else
@@ -52,15 +52,15 @@ Public Class ucConfig
                 End If
             End If
 
-            If ddlM_PASV.SelectedValue <> h("m_PASV") Then
+            If ddlM_PASV.SelectedValue <> stored("m_PASV") Then
                 Config.Modify("m_PASV", ddlM_PASV.SelectedValue)
             End If
 
-            If ddlM_MsgLevel.SelectedValue <> h("m_MsgLevel") Then
+            If ddlM_MsgLevel.SelectedValue <> stored("m_MsgLevel") Then
                 Config.Modify("m_MsgLevel", ddlM_MsgLevel.SelectedValue)
             End If
 
-            If txtMaxSize.Text <> h("MaxSize") Then
+            If txtMaxSize.Text <> stored("MaxSize") Then
                 If Integer.TryParse(txtMaxSize.Text, number) AndAlso number >= 1 AndAlso number <= 102400 Then
                     Config.Modify("MaxSize", txtMaxSize.Text)
                     Config.ModifyMaxRequestLength(CInt(txtMaxSize.Text))
@@ -69,15 +69,15 @@ Public Class ucConfig
                 End If
             End If
 
-            If txtAllowEdit.Text <> h("AllowEdit") Then
+            If txtAllowEdit.Text <> stored("AllowEdit") Then
                 Config.Modify("AllowEdit", txtAllowEdit.Text)
             End If
 
-            If txtUsername.Text <> h("Username") Then
+            If txtUsername.Text <> stored("Username") Then
                 Config.Modify("Username", txtUsername.Text)
             End If
 
-            If txtPassword.Text <> h("Password") Then
+            If txtPassword.Text <> stored("Password") Then
                 Config.Modify("Password", System.Web.Security.FormsAuthentication.HashPasswordForStoringInConfigFile(String.Format("{0}{1}{2}", System.Web.HttpRuntime.BinDirectory.ToLower, txtPassword.Text, "FtpPortal"), "SHA1"))
             End If
 
@@ -86,7 +86,7 @@ Public Class ucConfig
         End Try
     End Sub
 
-    Protected Sub cbAllowAny_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbAllowAny.SelectedIndexChanged
+    Protected Sub rbAllowAny_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbAllowAny.SelectedIndexChanged
         Config.Modify("AllowAny", rbAllowAny.SelectedValue)
     End Sub
 

@@ -13,20 +13,20 @@ Public Class ucLogViewer
     ''' </summary>
     Function FormatRowFilter() As String
         Dim value As String
-        Dim tStr As String = ""
+        Dim filter As String = ""
         value = Request.Form.Item("SiteUrl")
-        If value <> "" Then tStr &= String.Format("And SiteUrl='{0}' ", value.Replace("'", "''"))
+        If value <> "" Then filter &= String.Format("And SiteUrl='{0}' ", value.Replace("'", "''"))
         value = Request.Form.Item("username")
-        If value <> "" Then tStr &= String.Format("And username='{0}' ", value.Replace("'", "''"))
+        If value <> "" Then filter &= String.Format("And username='{0}' ", value.Replace("'", "''"))
         value = Request.Form.Item("IpAddress")
-        If value <> "" Then tStr &= String.Format("And IpAddress='{0}' ", value.Replace("'", "''"))
+        If value <> "" Then filter &= String.Format("And IpAddress='{0}' ", value.Replace("'", "''"))
         value = Request.Form.Item("CreateDate")
-        If value <> "" Then tStr &= String.Format("And CreateDate='#{0}#' ", value.Replace("'", "''"))
+        If value <> "" Then filter &= String.Format("And CreateDate='#{0}#' ", value.Replace("'", "''"))
 
         ' Cuts the leading "And" off the first clause, so "And username='a' And IpAddress='b' "
         ' becomes " username='a' And IpAddress='b' ".
-        If tStr <> "" Then tStr = tStr.Substring(3)
-        Return tStr
+        If filter <> "" Then filter = filter.Substring(3)
+        Return filter
     End Function
     ''' <summary>
     ''' A zero size shows as blank rather than as a formatted size.
@@ -41,11 +41,11 @@ Public Class ucLogViewer
         Dim f = New FileInfo(LogDbDropdownlist1.SelectedValue)
         If Not f.Exists Then Exit Sub
 
-        litSize.Text = String.Format("{0}", AppHelper.DisplayFileSize(f.Length))
+        litSize.Text = AppHelper.DisplayFileSize(f.Length)
         Dim ds As DataView
-        Dim LogViewer = New Logger(Web.HttpRuntime.AppDomainAppPath, LogDbDropdownlist1.SelectedItem.Text)
-        litLogRange.Text = LogViewer.GetLogRange
-        ds = LogViewer.GetLogView
+        Dim log = New Logger(Web.HttpRuntime.AppDomainAppPath, LogDbDropdownlist1.SelectedItem.Text)
+        litLogRange.Text = log.GetLogRange
+        ds = log.GetLogView
         ds.RowFilter = FormatRowFilter()
         ' If the filter matches nothing, the full unfiltered log is shown instead, along with a
         ' notice.
@@ -57,13 +57,13 @@ Public Class ucLogViewer
         MyGridView1.PageSize = ddlPageSize.SelectedValue
         MyGridView1.DataSource = ds
         MyGridView1.DataBind()
-        ' GernDDL finds its dropdowns in the footer row, so they are filled only when the grid
-        ' produced one.
+        ' FillFilterList finds its dropdowns in the footer row, so they are filled only when the
+        ' grid produced one.
         If MyGridView1.FooterRow IsNot Nothing Then
-            GernDDL(LogViewer, "SiteUrl")
-            GernDDL(LogViewer, "username")
-            GernDDL(LogViewer, "IpAddress")
-            GernDDL(LogViewer, "CreateDate")
+            FillFilterList(log, "SiteUrl")
+            FillFilterList(log, "username")
+            FillFilterList(log, "IpAddress")
+            FillFilterList(log, "CreateDate")
         End If
 
         If ds IsNot Nothing Then litRowCount.Text = String.Format("共<span>{0}</span>筆紀錄", ds.Count)
@@ -73,28 +73,28 @@ Public Class ucLogViewer
     ''' entry meaning no filter. It then reselects the posted value so the filter survives
     ''' postbacks.
     ''' </summary>
-    Sub GernDDL(ByRef log As Logger, ByVal key As String)
-        Dim DS As DataView = log.GetLogView(String.Format("distinct {0}", key), "")
-        Dim DDL As DropDownList = CType(MyGridView1.FooterRow.FindControl(String.Format("ddl{0}", key)), DropDownList)
-        DDL.Items.Add("") '空
+    Sub FillFilterList(ByRef log As Logger, ByVal key As String)
+        Dim values As DataView = log.GetLogView(String.Format("distinct {0}", key), "")
+        Dim list As DropDownList = CType(MyGridView1.FooterRow.FindControl(String.Format("ddl{0}", key)), DropDownList)
+        list.Items.Add("") '空
         Dim i As Integer
-        For i = 0 To DS.Count - 1
-            DDL.Items.Add(New ListItem(DS(i)(0), DS(i)(0)))
+        For i = 0 To values.Count - 1
+            list.Items.Add(New ListItem(values(i)(0), values(i)(0)))
         Next
         ' The key is also the form field name read back here and in FormatRowFilter.
-        DDL.Attributes.Add("onchange", String.Format("changevalue('{0}',this.value)", key))
+        list.Attributes.Add("onchange", String.Format("changevalue('{0}',this.value)", key))
 
         Dim defaultValue As String = Request.Form.Item(key)
         If defaultValue <> "" Then
-            DDL.SelectedValue = defaultValue
+            list.SelectedValue = defaultValue
         End If
     End Sub
     ''' <summary>
     ''' Only the index is set here. Rebinding happens in PreRender, which runs after this event.
     ''' </summary>
     Private Sub MyGridView_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles MyGridView1.PageIndexChanging
-        Dim tgv As MyGridView = CType(sender, MyGridView)
-        tgv.PageIndex = e.NewPageIndex
+        Dim grid As MyGridView = CType(sender, MyGridView)
+        grid.PageIndex = e.NewPageIndex
     End Sub
 
     Protected Sub btnSaveDB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveDB.Click
@@ -102,9 +102,9 @@ Public Class ucLogViewer
             AppHelper.Msgbox("沒有 Log 檔可以封存 !", True)
             Exit Sub
         End If
-        Dim LogViewer = New Logger(Web.HttpRuntime.AppDomainAppPath, "System.log")
+        Dim log = New Logger(Web.HttpRuntime.AppDomainAppPath, "System.log")
         ' Success is reported only when compaction succeeds; Compact_MDB reports its own errors.
-        If Compact_MDB(LogViewer.SaveAndCreateNewLog()) Then
+        If Compact_MDB(log.SaveAndCreateNewLog()) Then
             AppHelper.Msgbox("封存完成 !", True)
         End If
     End Sub
@@ -159,8 +159,8 @@ Public Class ucLogViewer
     ''' System.log the file name is "System.log.xls".
     ''' </summary>
     Protected Sub btnExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport.Click
-        Dim LogViewer As New Logger(Web.HttpRuntime.AppDomainAppPath, LogDbDropdownlist1.SelectedItem.Text)
-        Dim ds = LogViewer.GetLogView
+        Dim log As New Logger(Web.HttpRuntime.AppDomainAppPath, LogDbDropdownlist1.SelectedItem.Text)
+        Dim ds = log.GetLogView
 
         ds.RowFilter = FormatRowFilter()
 
