@@ -13,8 +13,8 @@ Public Class ucTitle
         enTitle.Attributes.Add("onkeyup", "showWordCount(this,'enmsg')")
     End Sub
     ''' <summary>
-    ''' Overwrites both title files as UTF-8 on every save. If the first write fails, the second
-    ''' file is left unchanged.
+    ''' Overwrites both title files as UTF-8 on every save. Both are opened, and so emptied, before
+    ''' either is written.
     ''' </summary>
     Protected Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
         Try
